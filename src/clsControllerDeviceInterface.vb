@@ -424,4 +424,190 @@ Public Structure ProcessResult
     Public DocInfo As DocumentInfo
     Public ImagesInfo As ImagesInfo
     Public MSRInfo As MSRInfo
+
+    ''' <summary>
+    ''' Builds each part from the root's child of the same name. A part absent from the reply
+    ''' keeps its default. Image entries are named ImageURLn, ImageSizen and SHAKeyn, with n
+    ''' counted from 1 up to Number.
+    ''' </summary>
+    Friend Sub New(ByVal xeElement As XmlElement)
+
+        For Each xeCurrent As XmlElement In xeElement
+
+            Select Case xeCurrent.Name
+                Case "CommandStatus"
+                    Me.CommandStatus = New CommandStatus(xeCurrent)
+                Case "DeviceStatus"
+                    Me.DeviceStatus = New DeviceStatus(xeCurrent)
+                Case "DocInfo"
+                    Me.DocInfo = New DocumentInfo(xeCurrent)
+                Case "MSRInfo"
+                    Me.MSRInfo = New MSRInfo(xeCurrent)
+                Case "ImagesInfo"
+                    Me.ImagesInfo.NumImages = UInt32.Parse(xeCurrent("Number").InnerText)
+                    ReDim Me.ImagesInfo.Images(CInt(Me.ImagesInfo.NumImages) - 1)
+                    For intIndex As Integer = 0 To CInt(Me.ImagesInfo.NumImages) - 1
+                        Me.ImagesInfo.Images(intIndex) = New ImageInfo(xeCurrent("SHAKey" & (intIndex + 1)).InnerText, UInt32.Parse(xeCurrent("ImageSize" & (intIndex + 1)).InnerText), xeCurrent("ImageURL" & (intIndex + 1)).InnerText)
+                    Next
+            End Select
+
+        Next
+
+    End Sub
 End Structure
+
+''' <summary>
+''' The native MTMICR driver. Every function returns the driver's status untouched. A native call
+''' that fills a buffer takes the buffer's size in and gives the size written back; the Friend
+''' wrapper of the same name makes the buffer for the caller.
+''' </summary>
+Friend Module modMTMICR
+
+    Private Const DEVICE_NAME_SIZE As Integer = 256
+    Private Const XML_BUFFER_SIZE As Integer = 65536
+
+    <DllImport("MTMICR", CharSet:=CharSet.Ansi)>
+    Friend Function MTMICROpenDevice(ByVal strDeviceName As String) As MICR_STATUS
+    End Function
+
+    <DllImport("MTMICR", CharSet:=CharSet.Ansi)>
+    Friend Function MTMICRCloseDevice(ByVal strDeviceName As String) As MICR_STATUS
+    End Function
+
+    <DllImport("MTMICR", EntryPoint:="MTMICRGetDevice", CharSet:=CharSet.Ansi)>
+    Private Function NativeGetDevice(ByVal intIndex As Integer, ByVal sbDevice As StringBuilder, ByRef uintSize As UInteger) As MICR_STATUS
+    End Function
+
+    <DllImport("MTMICR", EntryPoint:="MTMICRQueryInfo", CharSet:=CharSet.Ansi)>
+    Private Function NativeQueryInfo(ByVal strDeviceName As String, ByVal strInfoName As String, ByVal sbReturnXML As StringBuilder, ByRef uintSize As UInteger) As MICR_STATUS
+    End Function
+
+    <DllImport("MTMICR", EntryPoint:="MTMICRSendCommand", CharSet:=CharSet.Ansi)>
+    Private Function NativeSendCommand(ByVal strDeviceName As String, ByVal strCommand As String, ByVal sbReturnXML As StringBuilder, ByRef uintSize As UInteger) As MICR_STATUS
+    End Function
+
+    <DllImport("MTMICR", EntryPoint:="MTMICRProcessCheck", CharSet:=CharSet.Ansi)>
+    Private Function NativeProcessCheck(ByVal strDeviceName As String, ByVal strOptions As String, ByVal sbResult As StringBuilder, ByRef uintSize As UInteger) As MICR_STATUS
+    End Function
+
+    <DllImport("MTMICR", EntryPoint:="MTMICRGetImage", CharSet:=CharSet.Ansi)>
+    Private Function NativeGetImage(ByVal strDeviceName As String, ByVal strImageURL As String, <Out> ByVal bytImage As Byte(), ByRef uintSize As UInteger) As MICR_STATUS
+    End Function
+
+    Friend Function MTMICRGetDevice(ByVal intIndex As Integer, ByRef strDevice As String) As MICR_STATUS
+        Dim sbDevice As New StringBuilder(DEVICE_NAME_SIZE)
+        MTMICRGetDevice = NativeGetDevice(intIndex, sbDevice, CUInt(DEVICE_NAME_SIZE))
+        strDevice = sbDevice.ToString
+    End Function
+
+    Friend Function MTMICRQueryInfo(ByVal strDeviceName As String, ByVal strInfoName As String, ByRef strReturnXML As String) As MICR_STATUS
+        Dim sbReturnXML As New StringBuilder(XML_BUFFER_SIZE)
+        MTMICRQueryInfo = NativeQueryInfo(strDeviceName, strInfoName, sbReturnXML, CUInt(XML_BUFFER_SIZE))
+        strReturnXML = sbReturnXML.ToString
+    End Function
+
+    Friend Function MTMICRSendCommand(ByVal strDeviceName As String, ByVal strCommand As String, ByRef strReturnXML As String) As MICR_STATUS
+        Dim sbReturnXML As New StringBuilder(XML_BUFFER_SIZE)
+        MTMICRSendCommand = NativeSendCommand(strDeviceName, strCommand, sbReturnXML, CUInt(XML_BUFFER_SIZE))
+        strReturnXML = sbReturnXML.ToString
+    End Function
+
+    Friend Function MTMICRProcessCheck(ByVal strDeviceName As String, ByVal strOptions As String, ByRef strResult As String) As MICR_STATUS
+        Dim sbResult As New StringBuilder(XML_BUFFER_SIZE)
+        MTMICRProcessCheck = NativeProcessCheck(strDeviceName, strOptions, sbResult, CUInt(XML_BUFFER_SIZE))
+        strResult = sbResult.ToString
+    End Function
+
+    ''' <summary>
+    ''' uintImageSize is the size that the scan reported for the image; the array is cut to the
+    ''' size that the driver wrote.
+    ''' </summary>
+    Friend Function MTMICRGetImage(ByVal strDeviceName As String, ByVal strImageURL As String, ByRef bytImage As Byte(), ByVal uintImageSize As UInteger) As MICR_STATUS
+        ReDim bytImage(CInt(uintImageSize) - 1)
+        MTMICRGetImage = NativeGetImage(strDeviceName, strImageURL, bytImage, uintImageSize)
+        ReDim Preserve bytImage(CInt(uintImageSize) - 1)
+    End Function
+
+End Module
+
+''' <summary>
+''' The public entry to one scanner: attached through the native driver by its device name, or on
+''' the network by its Uri. Each member calls the form of modDeviceInterface that fits how the
+''' instance was made.
+''' </summary>
+Public Class ControllerDeviceInterface
+
+    Private ReadOnly strDeviceName As String
+    Private ReadOnly uDeviceUri As Uri
+    Private wcClient As WebClient
+
+    ''' <summary>
+    ''' Lists the scanners attached through the native driver.
+    ''' </summary>
+    Public Shared Function EnumDevices() As List(Of String)
+        Return DeviceEnumDevices()
+    End Function
+
+    Public Sub New(ByVal strDeviceName As String)
+        Me.strDeviceName = strDeviceName
+    End Sub
+
+    Public Sub New(ByVal uDeviceUri As Uri)
+        Me.uDeviceUri = uDeviceUri
+    End Sub
+
+    ''' <summary>
+    ''' On the network, Open makes the WebClient that every later call goes through.
+    ''' </summary>
+    Public Sub Open()
+        If uDeviceUri Is Nothing Then
+            DeviceOpenDevice(strDeviceName)
+        Else
+            wcClient = New WebClient
+        End If
+    End Sub
+
+    Public Sub Close()
+        If uDeviceUri Is Nothing Then
+            DeviceCloseDevice(strDeviceName)
+        Else
+            wcClient.Dispose()
+            wcClient = Nothing
+        End If
+    End Sub
+
+    Public Function ReadDeviceUsage() As DeviceUsage
+        If uDeviceUri Is Nothing Then Return modDeviceInterface.ReadDeviceUsage(strDeviceName)
+        Return modDeviceInterface.ReadDeviceUsage(uDeviceUri, wcClient)
+    End Function
+
+    Public Function ReadDeviceCapabilities() As DeviceCapabilities
+        If uDeviceUri Is Nothing Then Return modDeviceInterface.ReadDeviceCapabilities(strDeviceName)
+        Return modDeviceInterface.ReadDeviceCapabilities(uDeviceUri, wcClient)
+    End Function
+
+    Public Function ReadDeviceStatus() As DeviceStatus
+        If uDeviceUri Is Nothing Then Return modDeviceInterface.ReadDeviceStatus(strDeviceName)
+        Return modDeviceInterface.ReadDeviceStatus(uDeviceUri, wcClient)
+    End Function
+
+    ''' <summary>
+    ''' The serial number has no network form, so a scanner on the network raises
+    ''' MICR_ST_FUNCTION_NOT_SUPPORTED.
+    ''' </summary>
+    Public Function GetImageSafeSerial() As String
+        If uDeviceUri IsNot Nothing Then HandleError(MICR_STATUS.MICR_ST_FUNCTION_NOT_SUPPORTED)
+        Return GetDeviceImageSafeSerial(strDeviceName)
+    End Function
+
+    Public Function ProcessDocument(ByVal options As DocumentProcess) As ProcessResult
+        If uDeviceUri Is Nothing Then Return DeviceProcessDocument(strDeviceName, options)
+        Return DeviceProcessDocument(uDeviceUri, wcClient, options)
+    End Function
+
+    Public Function DownloadImage(ByVal image As ImageInfo) As Byte()
+        If uDeviceUri Is Nothing Then Return DeviceDownloadImage(strDeviceName, image.ImageURL, image.ImageSize)
+        Return DeviceDownloadImage(uDeviceUri, wcClient, image.ImageURL, image.ImageSize)
+    End Function
+
+End Class

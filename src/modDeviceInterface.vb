@@ -175,7 +175,7 @@ Friend Module modDeviceInterface
       ' could be incomplete.
       xwWriter.Flush()
       ' This must run before the Finally block disposes msBuffer.
-      strOptionsCommand = Encoding.UTF8.GetString(msBuffer.GetBuffer)
+      strOptionsCommand = Encoding.UTF8.GetString(msBuffer.ToArray)
     Finally
       ' Runs even if Compile or Save throws, so the stream is released on every path.
       If msBuffer IsNot Nothing Then msBuffer.Dispose()
@@ -217,7 +217,7 @@ Friend Module modDeviceInterface
       docOptionsXML.Normalize()
       docOptionsXML.Save(xwWriter)
       xwWriter.Flush()
-      strOptionsCommand = Encoding.UTF8.GetString(msBuffer.GetBuffer)
+      strOptionsCommand = Encoding.UTF8.GetString(msBuffer.ToArray)
     Finally
       If msBuffer IsNot Nothing Then msBuffer.Dispose()
     End Try
@@ -503,7 +503,7 @@ Friend Module modDeviceInterface
       Case ProcessReadMICR.E13B : Return "E13B"
       Case ProcessReadMICR.CMC7 : Return "CMC7"
       Case ProcessReadMICR.All : Return "ALL"
-      Case ProcessReadMICR.No : Return "NO"
+      Case ProcessReadMICR.None : Return "NO"
       Case Else
         Throw New ExcellaException("Unknown Process.ReadMICR value (" & rmRead & ")", MICR_STATUS.MICR_ST_BAD_DATA)
     End Select
@@ -513,7 +513,7 @@ Friend Module modDeviceInterface
   Friend Function GetEndorse(ByVal peEndorse As ProcessEndorse) As String
 
     Select Case peEndorse
-      Case ProcessEndorse.No : Return "NO"
+      Case ProcessEndorse.None : Return "NO"
       Case ProcessEndorse.Back : Return "BACK"
       Case ProcessEndorse.Front : Return "FRONT"
       Case ProcessEndorse.Both : Return "BOTH"
@@ -528,9 +528,9 @@ Friend Module modDeviceInterface
     Select Case pdfFeed
       Case ProcessDocumentFeed.Manual : Return "MANUAL"
       Case ProcessDocumentFeed.Autofeed : Return "AUTOFEED"
-      Case ProcessDocumentFeed.ID : Return "ID"
-      Case ProcessDocumentFeed.MSR : Return "MSR"
-      Case ProcessDocumentFeed.All : Return "ALL"
+      Case ProcessDocumentFeed.IDCard : Return "ID"
+      Case ProcessDocumentFeed.MagStripe : Return "MSR"
+      Case ProcessDocumentFeed.Any : Return "ALL"
       Case Else
         Throw New ExcellaException("Unknown Process.DocumentFeed value (" & pdfFeed & ")", MICR_STATUS.MICR_ST_BAD_DATA)
     End Select
@@ -540,8 +540,8 @@ Friend Module modDeviceInterface
   Friend Function GetPrintFont(ByVal pfFont As PrintFont) As String
 
     Select Case pfFont
-      Case PrintFont.Font1 : Return "INTFONT1"
-      Case PrintFont.Font2 : Return "INTFONT2"
+      Case PrintFont.Small : Return "INTFONT1"
+      Case PrintFont.Large : Return "INTFONT2"
       Case Else
         Throw New ExcellaException("Unknown PrintFont value (" & pfFont & ")", MICR_STATUS.MICR_ST_BAD_DATA)
     End Select
@@ -563,8 +563,8 @@ Friend Module modDeviceInterface
   Friend Function GetImageColor(ByVal icColor As ImageColor) As String
 
     Select Case icColor
-      Case ImageColor.Bitonal : Return "BW"
-      Case ImageColor.Grayscale : Return "GRAY8"
+      Case ImageColor.Monochrome : Return "BW"
+      Case ImageColor.Greyscale : Return "GRAY8"
       Case ImageColor.Color : Return "COL24"
       Case Else
         Throw New ExcellaException("Unknown ImageColor value (" & icColor & ")", MICR_STATUS.MICR_ST_BAD_DATA)
@@ -575,8 +575,8 @@ Friend Module modDeviceInterface
   Friend Function GetImageResolution(ByVal irRes As ImageResolution) As String
 
     Select Case irRes
-      Case ImageResolution.res100x100 : Return "100x100"
-      Case ImageResolution.res200x200 : Return "200x200"
+      Case ImageResolution.Low : Return "100x100"
+      Case ImageResolution.High : Return "200x200"
       Case Else
         Throw New ExcellaException("Unknown ImageColor value (" & irRes & ")", MICR_STATUS.MICR_ST_BAD_DATA)
     End Select
@@ -598,8 +598,8 @@ Friend Module modDeviceInterface
   Friend Function GetImageFileType(ByVal iftType As ImageFileType) As String
 
     Select Case iftType
-      Case ImageFileType.Tif : Return "TIF"
-      Case ImageFileType.Jpg : Return "JPG"
+      Case ImageFileType.Tiff : Return "TIF"
+      Case ImageFileType.Jpeg : Return "JPG"
       Case ImageFileType.Bmp : Return "BMP"
       Case Else
         Throw New ExcellaException("Unknown ImageFileType value (" & iftType & ")", MICR_STATUS.MICR_ST_BAD_DATA)

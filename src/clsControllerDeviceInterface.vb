@@ -500,22 +500,27 @@ Friend Module modMTMICR
         strDevice = sbDevice.ToString
     End Function
 
-    Friend Function MTMICRQueryInfo(ByVal strDeviceName As String, ByVal strInfoName As String, ByRef strReturnXML As String) As MICR_STATUS
+    Private Delegate Function XMLCall(ByVal strDeviceName As String, ByVal strArgument As String, ByVal sbReturnXML As StringBuilder, ByRef uintSize As UInteger) As MICR_STATUS
+
+    ''' <summary>
+    ''' Makes the reply buffer for a native call that answers in XML.
+    ''' </summary>
+    Private Function CallForXML(ByVal xcCall As XMLCall, ByVal strDeviceName As String, ByVal strArgument As String, ByRef strReturnXML As String) As MICR_STATUS
         Dim sbReturnXML As New StringBuilder(XML_BUFFER_SIZE)
-        MTMICRQueryInfo = NativeQueryInfo(strDeviceName, strInfoName, sbReturnXML, CUInt(XML_BUFFER_SIZE))
+        CallForXML = xcCall(strDeviceName, strArgument, sbReturnXML, CUInt(XML_BUFFER_SIZE))
         strReturnXML = sbReturnXML.ToString
+    End Function
+
+    Friend Function MTMICRQueryInfo(ByVal strDeviceName As String, ByVal strInfoName As String, ByRef strReturnXML As String) As MICR_STATUS
+        Return CallForXML(AddressOf NativeQueryInfo, strDeviceName, strInfoName, strReturnXML)
     End Function
 
     Friend Function MTMICRSendCommand(ByVal strDeviceName As String, ByVal strCommand As String, ByRef strReturnXML As String) As MICR_STATUS
-        Dim sbReturnXML As New StringBuilder(XML_BUFFER_SIZE)
-        MTMICRSendCommand = NativeSendCommand(strDeviceName, strCommand, sbReturnXML, CUInt(XML_BUFFER_SIZE))
-        strReturnXML = sbReturnXML.ToString
+        Return CallForXML(AddressOf NativeSendCommand, strDeviceName, strCommand, strReturnXML)
     End Function
 
     Friend Function MTMICRProcessCheck(ByVal strDeviceName As String, ByVal strOptions As String, ByRef strResult As String) As MICR_STATUS
-        Dim sbResult As New StringBuilder(XML_BUFFER_SIZE)
-        MTMICRProcessCheck = NativeProcessCheck(strDeviceName, strOptions, sbResult, CUInt(XML_BUFFER_SIZE))
-        strResult = sbResult.ToString
+        Return CallForXML(AddressOf NativeProcessCheck, strDeviceName, strOptions, strResult)
     End Function
 
     ''' <summary>

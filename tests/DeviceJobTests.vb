@@ -127,7 +127,7 @@ Public Class DriverJobTests
 
     <Fact>
     Public Sub ImageNotInTheLastScanIsNotFound()
-        Dim iiMissing As ImageInfo
+        Dim iiMissing As New ImageInfo
         iiMissing.ImageURL = "/images/0_1_FRONT.JPG"
         iiMissing.ImageSize = 4096
         Assert.Equal(MICR_STATUS.MICR_ST_IMAGE_NOT_FOUND, Assert.Throws(Of ExcellaException)(Function() cdiDevice.DownloadImage(iiMissing)).Status)

@@ -31,7 +31,7 @@ Friend Module modDeviceInterface
   ''' </summary>
   Friend Function DeviceEnumDevices() As List(Of String)
 
-    Dim strResult As MICR_STATUS
+    Dim msResult As MICR_STATUS
     Dim strDevice As String = Nothing
     Dim arrDeviceNames As New List(Of String)
     Dim i As Integer = 0
@@ -40,11 +40,11 @@ Friend Module modDeviceInterface
     'The loop will exit at MTMICRGetDevice returns MICR_ST_DEVICE_NOT_FOUND.
     Do
       i += 1
-      strResult = MTMICRGetDevice(i, strDevice)
-      If strResult = MICR_STATUS.MICR_ST_DEVICE_NOT_FOUND Then
+      msResult = MTMICRGetDevice(i, strDevice)
+      If msResult = MICR_STATUS.MICR_ST_DEVICE_NOT_FOUND Then
         Exit Do
       Else
-        HandleError(strResult)
+        HandleError(msResult)
         ' The untrimmed name is tested but the trimmed name is stored, so callers get names
         ' without surrounding blanks.
         If Regex.IsMatch(strDevice, FIND_DEVICE_REGEX) Then arrDeviceNames.Add(strDevice.Trim)
@@ -58,17 +58,17 @@ Friend Module modDeviceInterface
 
   Friend Sub DeviceOpenDevice(ByVal strDeviceName As String)
 
-    Dim strResult As MICR_STATUS
-    strResult = MTMICROpenDevice(strDeviceName)
-    HandleError(strResult)
+    Dim msResult As MICR_STATUS
+    msResult = MTMICROpenDevice(strDeviceName)
+    HandleError(msResult)
 
   End Sub
 
   Friend Sub DeviceCloseDevice(ByVal strDeviceName As String)
 
-    Dim strResult As MICR_STATUS
-    strResult = MTMICRCloseDevice(strDeviceName)
-    HandleError(strResult)
+    Dim msResult As MICR_STATUS
+    msResult = MTMICRCloseDevice(strDeviceName)
+    HandleError(msResult)
 
   End Sub
 
@@ -152,7 +152,7 @@ Friend Module modDeviceInterface
   ''' </summary>
   Friend Function DeviceProcessDocument(ByVal strDeviceName As String, ByVal options As DocumentProcess) As ProcessResult
 
-    Dim strResult As MICR_STATUS
+    Dim msResult As MICR_STATUS
     Dim strProcessResult As String = Nothing
     Dim strOptionsCommand As String
     Dim docOptionsXML As New XmlDocument
@@ -183,8 +183,8 @@ Friend Module modDeviceInterface
 
     'Send the process scan command to the device with the generated command string.
     'This call may take a while to return, leaving the function blocked during process execution.
-    strResult = MTMICRProcessCheck(strDeviceName, strOptionsCommand, strProcessResult)
-    HandleError(strResult)
+    msResult = MTMICRProcessCheck(strDeviceName, strOptionsCommand, strProcessResult)
+    HandleError(msResult)
 
     docProcessResult.XmlResolver = Nothing
     ' Trimmed because whitespace before an XML declaration makes LoadXml fail.
@@ -231,10 +231,10 @@ Friend Module modDeviceInterface
 
   Friend Function DeviceDownloadImage(ByVal strDeviceName As String, ByVal strImageURL As String, ByVal uintImageSize As UInteger) As Byte()
 
-    Dim strResult As MICR_STATUS
+    Dim msResult As MICR_STATUS
     Dim bytImage As Byte() = Nothing
-    strResult = MTMICRGetImage(strDeviceName, strImageURL, bytImage, uintImageSize)
-    HandleError(strResult)
+    msResult = MTMICRGetImage(strDeviceName, strImageURL, bytImage, uintImageSize)
+    HandleError(msResult)
 
     Return bytImage
 
@@ -260,12 +260,12 @@ Friend Module modDeviceInterface
   ''' </summary>
   Private Function QueryInfo(ByVal strDeviceName As String, ByVal strInfoName As String) As XmlDocument
 
-    Dim strResult As MICR_STATUS
+    Dim msResult As MICR_STATUS
     Dim strReturnXML As String = Nothing
     Dim Node As XmlDocument
 
-    strResult = MTMICRQueryInfo(strDeviceName, strInfoName, strReturnXML)
-    HandleError(strResult)
+    msResult = MTMICRQueryInfo(strDeviceName, strInfoName, strReturnXML)
+    HandleError(msResult)
 
     Node = New XmlDocument
     ' With no resolver, external DTDs and entities in the reply are not fetched.

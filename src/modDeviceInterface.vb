@@ -262,30 +262,30 @@ Friend Module modDeviceInterface
 
     Dim msResult As MICR_STATUS
     Dim strReturnXML As String = Nothing
-    Dim Node As XmlDocument
+    Dim docReturnXML As XmlDocument
 
     msResult = MTMICRQueryInfo(strDeviceName, strInfoName, strReturnXML)
     HandleError(msResult)
 
-    Node = New XmlDocument
+    docReturnXML = New XmlDocument
     ' With no resolver, external DTDs and entities in the reply are not fetched.
-    Node.XmlResolver = Nothing
-    Node.LoadXml(strReturnXML.Trim)
-    Return Node
+    docReturnXML.XmlResolver = Nothing
+    docReturnXML.LoadXml(strReturnXML.Trim)
+    Return docReturnXML
 
   End Function
 
   Private Function QueryInfo(ByVal uDeviceUri As Uri, ByRef wcClient As WebClient, ByVal strInfoName As String) As XmlDocument
 
     Dim strReturnXML As String
-    Dim Node As XmlDocument
+    Dim docReturnXML As XmlDocument
 
     ' strInfoName is concatenated without escaping, so only plain names pass through unchanged.
     strReturnXML = wcClient.DownloadString(New Uri(uDeviceUri, New Uri("/excella?DeviceInformation=" & strInfoName, UriKind.Relative)))
-    Node = New XmlDocument
-    Node.XmlResolver = Nothing
-    Node.LoadXml(strReturnXML.Trim)
-    Return Node
+    docReturnXML = New XmlDocument
+    docReturnXML.XmlResolver = Nothing
+    docReturnXML.LoadXml(strReturnXML.Trim)
+    Return docReturnXML
 
   End Function
 

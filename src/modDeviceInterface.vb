@@ -134,12 +134,12 @@ Friend Module modDeviceInterface
 
     If strReturnMessage.StartsWith("00") Then 'Do we have a valid card present? 
       ' The message must hold at least 4 + 2 × length characters, or Substring throws.
-      Dim intWWSerialLen As Integer = Integer.Parse(strReturnMessage.Substring(2, 2), Globalization.NumberStyles.HexNumber)
-      Dim strWWSerialNumber As String = ""
-      For i As Integer = 0 To intWWSerialLen - 1
-        strWWSerialNumber &= Chr(Integer.Parse(strReturnMessage.Substring(4 + (i * 2), 2), Globalization.NumberStyles.HexNumber))
+      Dim intSerialLength As Integer = Integer.Parse(strReturnMessage.Substring(2, 2), Globalization.NumberStyles.HexNumber)
+      Dim strSerialNumber As String = ""
+      For i As Integer = 0 To intSerialLength - 1
+        strSerialNumber &= Chr(Integer.Parse(strReturnMessage.Substring(4 + (i * 2), 2), Globalization.NumberStyles.HexNumber))
       Next
-      Return strWWSerialNumber.Substring(0, 7)
+      Return strSerialNumber.Substring(0, 7)
     Else
       Return Nothing
     End If

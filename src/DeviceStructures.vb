@@ -879,7 +879,7 @@ Public Structure ImageSettings
                 xeImageOptions.AppendChild(CreateTextElement("ImageSide" & CStr(i + 1), GetImageSide(Images(i).Side), xdDocument))
             Next
         Else
-            xeImageOptions.AppendChild(CreateTextElement("Number", CStr(0), xdDocument))
+            xeImageOptions.AppendChild(CreateTextElement("Number", "0", xdDocument))
         End If
         ' FilterB carries the monochrome offset and FilterG the greyscale one. The offsets are
         ' signed, so -3 is written as "-3".
@@ -891,8 +891,8 @@ Public Structure ImageSettings
         xeImageOptions.AppendChild(CreateTextElement("JPEGQC", CStr(ColorJpegQuality), xdDocument))
         xeImageOptions.AppendChild(CreateTextElement("JPEGQG", CStr(GreyscaleJpegQuality), xdDocument))
         ' The device receives YES or NO here, not the True or False text that CStr gives for a
-        ' Boolean. IIf returns Object, which is why CStr is applied to its result.
-        xeImageOptions.AppendChild(CreateTextElement("CalculateSHA1", CStr(IIf(CalculateSHA1, "YES", "NO")), xdDocument))
+        ' Boolean.
+        xeImageOptions.AppendChild(CreateTextElement("CalculateSHA1", If(CalculateSHA1, "YES", "NO"), xdDocument))
         ' Byte masks are written in decimal, not hex: &H7 becomes "7" and &H1F becomes "31".
         xeImageOptions.AppendChild(CreateTextElement("ScanLED1", CStr(FrontScanLEDBitmask), xdDocument))
         xeImageOptions.AppendChild(CreateTextElement("ScanLED2", CStr(BackScanLEDBitmask), xdDocument))

@@ -265,7 +265,7 @@ Public Structure CommandStatus
     Public BadData As String
     Public CheckDS As Boolean
     Public ResponseType As String
-    Public [ReturnCode] As UInt32
+    Public ReturnCode As UInt32
     Public ReturnMsg As String
     Public ErrorCount As UInt32
     Public Errors As List(Of KVError)
